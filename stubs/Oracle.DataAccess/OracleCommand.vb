@@ -1,0 +1,58 @@
+' Stand-in for ODP.NET's OracleCommand, OracleParameter and OracleDbType: runs the statement on MariaDB.
+Public Class OracleCommand
+    Implements IDisposable
+
+    Public Property CommandText As String
+    Public Property CommandType As CommandType = CommandType.Text
+    Public Property Connection As OracleConnection
+    Public Property Transaction As OracleTransaction
+    Public Property ArrayBindCount As Integer
+    Public ReadOnly Property Parameters As New List(Of OracleParameter)
+
+    Public Function ExecuteReader() As OracleDataReader
+        Return New OracleDataReader(MariaCommand(OracleSql.Translate(CommandText), -1).ExecuteReader())
+    End Function
+
+    ''' <summary>With ArrayBindCount n the statement runs n times, element i of each array parameter bound on run i.</summary>
+    Public Function ExecuteNonQuery() As Integer
+        Dim strSql = OracleSql.Translate(CommandText)
+        Dim intRows = 0
+        For intIdx = If(ArrayBindCount > 0, 0, -1) To ArrayBindCount - 1
+            Using cmd = MariaCommand(strSql, intIdx)
+                intRows += cmd.ExecuteNonQuery()
+            End Using
+        Next
+        Return intRows
+    End Function
+
+    Private Function MariaCommand(strSql As String, intIdx As Integer) As MySqlCommand
+        Dim cmd As New MySqlCommand(strSql, Connection.mcnnMaria)
+        For Each prm In Parameters
+            Dim objValue = prm.mobjValue
+            If intIdx >= 0 AndAlso TypeOf objValue Is Array Then objValue = DirectCast(objValue, Array).GetValue(intIdx)
+            cmd.Parameters.AddWithValue("@" & prm.mstrName, objValue)
+        Next
+        Return cmd
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+    End Sub
+
+End Class
+
+Public Class OracleParameter
+
+    Friend ReadOnly mstrName As String
+    Friend ReadOnly mobjValue As Object
+
+    Public Sub New(strName As String, typDb As OracleDbType, objValue As Object, typDirection As ParameterDirection)
+        mstrName = strName
+        mobjValue = objValue
+    End Sub
+
+End Class
+
+Public Enum OracleDbType
+    Int32
+    Int64
+End Enum
