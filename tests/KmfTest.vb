@@ -52,6 +52,23 @@ Public MustInherit Class KmfTest
         Return Table(strSQL, objValues).Rows(0)(0)
     End Function
 
+    '''<summary>Today's log file of clsCommDB, beside the test program.</summary>
+    Protected Function LogText() As String
+        Dim strPath = IO.Path.Combine(AppContext.BaseDirectory, "LOG", Format(Now, "yyyyMMdd") & ".log")
+        Return If(IO.File.Exists(strPath), IO.File.ReadAllText(strPath), "")
+    End Function
+
+    '''<summary>Fills a new table through fncLoad, which must succeed.</summary>
+    Protected Function Load(fncLoad As Func(Of DataTable, Boolean)) As DataTable
+        Dim dtbRows As New DataTable
+        Assert.True(fncLoad(dtbRows))
+        Return dtbRows
+    End Function
+
+    Protected Function Column(dtbRows As DataTable, strName As String) As Object()
+        Return dtbRows.Rows.Cast(Of DataRow)().Select(Function(dtrRow) dtrRow(strName)).ToArray()
+    End Function
+
     Private Function Command(strSQL As String, objValues() As Object) As OracleCommand
         Dim cmd = kmf.mcnnMate.CreateCommand()
         cmd.CommandText = strSQL
