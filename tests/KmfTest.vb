@@ -33,6 +33,12 @@ Public MustInherit Class KmfTest
         Assert.True(kmf.fnc顧客_新規())
     End Sub
 
+    ''' <summary>Adds a live URTZT row of company 1.</summary>
+    Protected Sub AddSale(intTenpo As Integer, lngKyaku As Long, intDate As Integer, intKubn As Integer, intDkubn As Integer, Optional decData3 As Decimal = 0)
+        Exec("INSERT INTO URTZT (KAISYA, TENPO, KYAKU, S_DATE, KUBN, DKUBN, DATA3, DATA10, DATA11, DELDATE) VALUES (1, :P0, :P1, :P2, :P3, :P4, :P5, 0, 0, 0)",
+             intTenpo, lngKyaku, intDate, intKubn, intDkubn, decData3)
+    End Sub
+
     ''' <summary>Runs SQL with the values bound to :P0, :P1, ...</summary>
     Protected Sub Exec(strSQL As String, ParamArray objValues() As Object)
         Using cmd = Command(strSQL, objValues)
