@@ -643,7 +643,7 @@ Partial Public Class mclsKMF
         strSQL = strSQL & "  ,TANTO   = " & mintTMNTNO
         ' Single quotes in the program ID are doubled so the value stays inside the SQL string
         ' literal.
-        strSQL = strSQL & "  ,PGMID   = ' " & Replace(mstrPGMIDA, "'", "''") & "'"
+        strSQL = strSQL & "  ,PGMID   = '" & Replace(mstrPGMIDA, "'", "''") & "'"
         strSQL = strSQL & "   WHERE KAISYA = " & mintKaisya
         strSQL = strSQL & "     AND CD > 10000 "
         strSQL = strSQL & "     AND SITE1 = 0 "
