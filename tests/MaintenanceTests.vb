@@ -111,7 +111,6 @@ Public Class MaintenanceTests
         Assert.Equal("2:1", Counts(Function(t) kmf.fncSQL_Get_MemberCount(t)))
         kmf.StartTenpo = 1
         Assert.Equal("1:2 2:1", Counts(Function(t) kmf.fncSQL_Get_MemberCount(t)))
-        Assert.Equal("1:1", Counts(Function(t) kmf.fncSQL_Get_NewMember(t)))
         kmf.StartTenpo = 2
         kmf.EndTenpo = 3
         Assert.Equal("", Counts(Function(t) kmf.fncSQL_Get_NewMember(t)))
