@@ -685,6 +685,7 @@ Partial Public Class mclsKMF
                     End If
                 Case Else
                     'なんもしね～よ
+                    Exit Function
             End Select
 
             strSQL = strSQL & " ,HENDATE = " & .mintHENDATE

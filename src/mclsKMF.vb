@@ -294,7 +294,7 @@ Partial Public Class mclsKMF
 
         drdMate.Close()
 
-        Return pblnResult
+        Return blnRet
 
     End Function
 

@@ -114,6 +114,15 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
+    Public Sub DmGet_DeletedCustomerIsAMiss()
+        Register(100, 101, Sub() kmf.mudtKMF(0).mintDELDATE = 20250101)
+        kmf.mudtKMF(0).mlngCD = 101
+        kmf.mudtKMF(0).mstrNM = "keep"
+        Assert.False(kmf.FncDM顧客_get())
+        Assert.Equal("keep", kmf.mudtKMF(0).mstrNM)
+    End Sub
+
+    <Fact>
     Public Sub Job4_RenumberMovesReferencesInsideCallersTransaction()
         Register(100, 101)
         Register(150, 150, Sub()

@@ -12,6 +12,8 @@ Public Class MaintenanceTests
         kmf.mtrnOracle = kmf.mcnnMate.BeginTransaction()
         Assert.True(kmf.Fnc取引日付_Syori(0, 20250301, 0, 1, 100, 101, 0, 20250302, 101500))
         Assert.True(kmf.Fnc取引日付_Syori(0, 20250201, 0, 1, 100, 101, 0, 20250303, 90000))
+        ' Any other DKUBN writes nothing and leaves the caller's transaction going.
+        Assert.True(kmf.Fnc取引日付_Syori(5, 20250401, 0, 1, 100, 101, 0, 20250402, 111500))
         kmf.mtrnOracle.Commit()
         Assert.Equal({20250301D, 20250302D, 20250302D, 101500D}, Table("SELECT UDATE, HENDATE, KOSDATE, KOSTIME FROM KMF").Rows(0).ItemArray)
     End Sub
