@@ -211,6 +211,14 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
+    Public Sub RunGivenSql_NextQueryLoadsIntoSameTable()
+        Register(100, 101)
+        Assert.True(kmf.fncSQL_DataTable_EXEC("SELECT NVL(CCD,0) AS CCD, 4 AS RANK FROM KMF"))
+        Assert.True(kmf.fncSQL_DataTable_EXEC("SELECT NVL(NM,' ') AS NM FROM KMF"))
+        Assert.Equal({"顧客101"}, Column(kmf.mDBTable, "NM"))
+    End Sub
+
+    <Fact>
     Public Sub Job21_FailureReturnsFalseAndLogs()
         Dim twOld = Console.Error
         Dim swErr As New IO.StringWriter
@@ -233,6 +241,17 @@ Public Class MaintenanceTests
         Assert.False(kmf.FncSQL_write_Exec_No("INSERT INTO NO_TABLE_C VALUES (1)"))
         Assert.Equal(0L, Value("SELECT COUNT(*) FROM TENPO"))
         Assert.Contains("NO_TABLE_C", LogText())
+    End Sub
+
+    <Fact>
+    Public Sub Failure_FailedLoadLeavesSessionWorking()
+        Register(100, 101)
+        Assert.True(kmf.fncSQL_DataTable_EXEC("SELECT 'ab' AS NM FROM DUAL"))
+        Assert.False(kmf.fncSQL_DataTable_EXEC("SELECT NM FROM KMF"))
+        Assert.True(kmf.FncSQL_write_Exec("UPDATE KMF SET CD = 200"))
+        Assert.False(kmf.fncSQL_DataTable_EXEC("SELECT NM FROM KMF"))
+        Assert.True(kmf.fncSQL_DataTable_EXEC("SELECT CD FROM KMF"))
+        Assert.Equal({200D}, Column(kmf.mDBTable, "CD"))
     End Sub
 
     <Fact>

@@ -52,6 +52,19 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub Numbers_ReadAsDecimalsWithoutTrailingZeros()
+        AddStoresAndCustomers()
+        Exec("INSERT INTO URTZM (KAISYA, CCD, S_DATE, KUBN, BGYO, URKEI, DELDATE) VALUES (1, 100, 20250101, 1, 0, 150, 0)")
+
+        Dim dtb = Load(Function(t) kmf.FncKMF_DataTable_Get_A(t, 3, False, True, 1, 1, 100, 100))
+        Assert.Equal({GetType(Decimal), GetType(Decimal)}, {dtb.Columns("TENPO").DataType, dtb.Columns("ZIPCD").DataType})
+        Assert.Equal("99999 123456", CStr(dtb.Rows(0)("TENPO")) & " " & CStr(dtb.Rows(0)("ZIPCD")))
+        Dim objURKEI = Load(Function(t) kmf.Fnc顧客ランク２_URTZM_Get(t, 20250101, 20251231, 0, 999)).Rows(0)("URKEI")
+        Assert.IsType(Of Decimal)(objURKEI)
+        Assert.Equal("150", objURKEI.ToString())
+    End Sub
+
+    <Fact>
     Public Sub Job9_OnlineMemberMemoAndSiteFlags()
         Register(1, 1)
         Register(2, 2, Sub() kmf.mudtKMF(0).mstrFNAME = "　 　")

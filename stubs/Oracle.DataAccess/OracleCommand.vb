@@ -10,7 +10,8 @@ Public Class OracleCommand
     Public ReadOnly Property Parameters As New List(Of OracleParameter)
 
     Public Function ExecuteReader() As OracleDataReader
-        Return New OracleDataReader(MariaCommand(OracleSql.Translate(CommandText), -1).ExecuteReader())
+        Connection.mdrdOpen = MariaCommand(OracleSql.Translate(CommandText), -1).ExecuteReader()
+        Return New OracleDataReader(Connection.mdrdOpen)
     End Function
 
     ''' <summary>With ArrayBindCount n the statement runs n times, element i of each array parameter bound on run i.</summary>
@@ -26,6 +27,7 @@ Public Class OracleCommand
     End Function
 
     Private Function MariaCommand(strSql As String, intIdx As Integer) As MySqlCommand
+        Connection.mdrdOpen?.Close()
         Dim cmd As New MySqlCommand(strSql, Connection.mcnnMaria)
         For Each prm In Parameters
             Dim objValue = prm.mobjValue

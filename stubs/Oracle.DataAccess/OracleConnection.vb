@@ -3,6 +3,8 @@ Public Class OracleConnection
     Implements IDisposable
 
     Friend mcnnMaria As MySqlConnection
+    ' The session's last reader: MariaDB runs no other command while it is open, Oracle does.
+    Friend mdrdOpen As MySqlDataReader
 
     ''' <summary>ODP.NET form: User Id=..;Password=..;Data Source=host[:port]/database</summary>
     Public Property ConnectionString As String

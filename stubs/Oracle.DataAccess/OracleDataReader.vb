@@ -1,4 +1,5 @@
 ' Stand-in for ODP.NET's OracleDataReader: a DbDataReader over MariaDB's reader, so DataTable.Load takes it.
+' As ODP.NET describes an Oracle result, every column allows NULL and every number is a Decimal.
 Public Class OracleDataReader
     Inherits DbDataReader
 
@@ -10,12 +11,12 @@ Public Class OracleDataReader
 
     Default Public Overrides ReadOnly Property Item(intOrdinal As Integer) As Object
         Get
-            Return mdrdMaria(intOrdinal)
+            Return GetValue(intOrdinal)
         End Get
     End Property
     Default Public Overrides ReadOnly Property Item(strName As String) As Object
         Get
-            Return mdrdMaria(strName)
+            Return GetValue(GetOrdinal(strName))
         End Get
     End Property
     Public Overrides ReadOnly Property Depth As Integer = 0
@@ -50,7 +51,12 @@ Public Class OracleDataReader
         mdrdMaria.Close()
     End Sub
     Public Overrides Function GetSchemaTable() As DataTable
-        Return mdrdMaria.GetSchemaTable()
+        Dim dtbSchema = mdrdMaria.GetSchemaTable()
+        For Each dtrColumn As DataRow In dtbSchema.Rows
+            dtrColumn("AllowDBNull") = True
+            If IsNumber(dtrColumn("DataType")) Then dtrColumn("DataType") = GetType(Decimal)
+        Next
+        Return dtbSchema
     End Function
     Public Overrides Function GetEnumerator() As IEnumerator
         Return mdrdMaria.GetEnumerator()
@@ -65,13 +71,19 @@ Public Class OracleDataReader
         Return mdrdMaria.GetDataTypeName(intOrdinal)
     End Function
     Public Overrides Function GetFieldType(intOrdinal As Integer) As Type
-        Return mdrdMaria.GetFieldType(intOrdinal)
+        Return If(IsNumber(mdrdMaria.GetFieldType(intOrdinal)), GetType(Decimal), mdrdMaria.GetFieldType(intOrdinal))
     End Function
+    ''' <summary>A number comes as a Decimal without trailing zeros (15001, not 15001.0000000000).</summary>
     Public Overrides Function GetValue(intOrdinal As Integer) As Object
-        Return mdrdMaria.GetValue(intOrdinal)
+        Dim objValue = mdrdMaria.GetValue(intOrdinal)
+        Return If(IsNumber(objValue.GetType()), CDec(objValue) / 1.0000000000000000000000000000D, objValue)
     End Function
     Public Overrides Function GetValues(objValues As Object()) As Integer
-        Return mdrdMaria.GetValues(objValues)
+        Dim intCount = Math.Min(objValues.Length, FieldCount)
+        For intIdx = 0 To intCount - 1
+            objValues(intIdx) = GetValue(intIdx)
+        Next
+        Return intCount
     End Function
     Public Overrides Function IsDBNull(intOrdinal As Integer) As Boolean
         Return mdrdMaria.IsDBNull(intOrdinal)
@@ -117,6 +129,10 @@ Public Class OracleDataReader
     End Function
     Public Overrides Function GetString(intOrdinal As Integer) As String
         Return mdrdMaria.GetString(intOrdinal)
+    End Function
+
+    Private Shared Function IsNumber(typValue As Type) As Boolean
+        Return Type.GetTypeCode(typValue) >= TypeCode.SByte AndAlso Type.GetTypeCode(typValue) <= TypeCode.Decimal
     End Function
 
 End Class
