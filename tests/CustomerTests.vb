@@ -72,6 +72,15 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
+    Public Sub Change_ValueThatDoesNotFitFailsAndKeepsRow()
+        Register(100, 101, Sub() kmf.mudtKMF(0).mintRANK = 2)
+        kmf.mudtKMF(0).mintRANK = 12
+        kmf.mbln有効(25) = True
+        Assert.False(kmf.fnc顧客_変更())
+        Assert.Equal({2D, 0D}, Table("SELECT RANK, HENDATE FROM KMF").Rows(0).ItemArray)
+    End Sub
+
+    <Fact>
     Public Sub Job3_LookUp()
         Register(100, 101, Sub() kmf.mudtKMF(0).mintNBRITU = 1)
         Register(100, 102, Sub() kmf.mudtKMF(0).mstrMEMO = "メモ")
@@ -111,6 +120,15 @@ Public Class CustomerTests
         Assert.Equal(101, kmf.mudtKMF(0).mlngCCD)
         Assert.Equal("顧客101", kmf.mudtKMF(0).mstrNM)
         Assert.Equal(" ", kmf.mudtKMF(0).mstrADDR1)
+    End Sub
+
+    <Fact>
+    Public Sub LookUp_MaxNameComparesBinary()
+        Register(100, 101, Sub() kmf.mudtKMF(0).mstrNM = "sato")
+        Register(100, 102, Sub() kmf.mudtKMF(0).mstrNM = "Tanaka")
+        kmf.mlngCd = 100
+        Assert.True(kmf.fncKmf_Check_MAXCCD())
+        Assert.Equal("sato", kmf.mstrKmf_Name)
     End Sub
 
     <Fact>

@@ -210,6 +210,21 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub Receivables_NumbersFollowTokuiOrder()
+        For Each lngCD In {200L, 102L, 101L, 100L}
+            Register(lngCD, lngCD, Sub()
+                                       kmf.mudtKMF(0).mlngUOYACD = If(lngCD = 200, 0, 100)
+                                       kmf.mudtKMF(0).mintSIME1 = 20
+                                   End Sub)
+        Next
+
+        Dim dtb = Load(Function(t) kmf.Fnc顧客売掛範囲取得_H0907QF(t, 0, 999, 20))
+        Assert.Equal({100D, 101D, 102D, 200D}, Column(dtb, "TOKUI"))
+        Dim decDenp = CDec(dtb.Rows(0)("DENP"))
+        Assert.Equal({decDenp, decDenp + 1, decDenp + 2, decDenp + 3}, Column(dtb, "DENP"))
+    End Sub
+
+    <Fact>
     Public Sub Receivables_ParentOnlyAndDkubn4()
         AddBillingGroup()
         AddSale(1, 501, 20250120, 0, 4)

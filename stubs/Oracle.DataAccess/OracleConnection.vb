@@ -26,7 +26,8 @@ Public Class OracleConnection
             .IgnoreCommandTransaction = True}
         mcnnMaria = New MySqlConnection(bldMaria.ConnectionString)
         mcnnMaria.Open()
-        Using cmd As New MySqlCommand("SET sql_mode = 'ORACLE'", mcnnMaria)
+        ' Strict mode: a value that doesn't fit its column fails, as ORA-01438 / ORA-12899 do.
+        Using cmd As New MySqlCommand("SET sql_mode = 'ORACLE,STRICT_ALL_TABLES'", mcnnMaria)
             cmd.ExecuteNonQuery()
         End Using
     End Sub

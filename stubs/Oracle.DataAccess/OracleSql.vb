@@ -17,6 +17,7 @@ Friend Module OracleSql
         strCode = Regex.Replace(strCode, "(?<![\w.])(\d+)(?=[A-Za-z_])", "$1 ")
         strCode = Regex.Replace(strCode, "\bFROM\s+DUAL\s*,", "FROM ", RegexOptions.IgnoreCase)
         strCode = Regex.Replace(strCode, "(?<![\w:]):(\w+)", "@$1")
+        strCode = KeepViewOrder(strCode)
         If strCode.Contains("(+)") Then strCode = OuterJoin(strCode)
         Return Regex.Replace(strCode, mchrOpen & "(\d+)" & mchrShut, Function(mtc) lstLiteral(CInt(mtc.Groups(1).Value)))
     End Function
@@ -48,6 +49,31 @@ Friend Module OracleSql
         lstCond.RemoveAll(Function(strCond) strCond.Contains("(+)"))
         Return strCode.Substring(0, intFrom) & "FROM (" & String.Join(",", lstItem) & ") LEFT JOIN " & strTable &
             " ON (" & String.Join(" AND ", lstOn).Replace("(+)", "") & ") WHERE " & String.Join(" AND ", lstCond) & " " & strCode.Substring(intEnd)
+    End Function
+
+    ' MariaDB drops the ORDER BY of a derived table that has no LIMIT; Oracle keeps the order of an
+    ' inline view, so such a view gets a LIMIT that holds every row.
+    Private Function KeepViewOrder(strCode As String) As String
+        For Each mtc In Regex.Matches(strCode, "\bORDER\s+BY\b", RegexOptions.IgnoreCase).Reverse()
+            Dim intOpen = Enclosing(strCode, mtc.Index, -1)
+            If intOpen >= 0 AndAlso Regex.IsMatch(strCode.Substring(intOpen + 1), "^\s*SELECT\b", RegexOptions.IgnoreCase) Then
+                strCode = strCode.Insert(Enclosing(strCode, mtc.Index, 1), " LIMIT 18446744073709551615 ")
+            End If
+        Next
+        Return strCode
+    End Function
+
+    ' The parenthesis that encloses intIndex, searched backwards (intStep -1) or forwards (1); -1 at top level.
+    Private Function Enclosing(strCode As String, intIndex As Integer, intStep As Integer) As Integer
+        Dim intLevel = 0
+        For intIdx = intIndex To If(intStep < 0, 0, strCode.Length - 1) Step intStep
+            If strCode(intIdx) = If(intStep < 0, ")"c, "("c) Then intLevel += 1
+            If strCode(intIdx) = If(intStep < 0, "("c, ")"c) Then
+                If intLevel = 0 Then Return intIdx
+                intLevel -= 1
+            End If
+        Next
+        Return -1
     End Function
 
     Private Function TopLevel(strCode As String, strWord As String, intStart As Integer) As Integer

@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Stand-in for the Oracle database: makes a MariaDB server run (as root, no systemd), creates the
-# database kmf and its user kmf/kmf afresh, and loads src/KMF.sql and oracle.sql in Oracle mode.
+# database kmf (binary, no-pad collation: text compares as in Oracle) and its user kmf/kmf afresh,
+# and loads src/KMF.sql and oracle.sql in Oracle mode.
 set -e
 cd "$(dirname "$0")/../.."
 if ! command -v mysqld_safe >/dev/null; then
@@ -18,7 +19,7 @@ if ! mariadb -e 'SELECT 1' >/dev/null 2>&1; then
 fi
 mariadb <<'SQL'
 DROP DATABASE IF EXISTS kmf;
-CREATE DATABASE kmf;
+CREATE DATABASE kmf CHARACTER SET utf8mb4 COLLATE utf8mb4_nopad_bin;
 CREATE USER IF NOT EXISTS 'kmf'@'localhost' IDENTIFIED BY 'kmf';
 GRANT ALL ON kmf.* TO 'kmf'@'localhost';
 SQL
