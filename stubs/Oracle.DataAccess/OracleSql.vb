@@ -55,25 +55,15 @@ Friend Module OracleSql
     ' inline view, so such a view gets a LIMIT that holds every row.
     Private Function KeepViewOrder(strCode As String) As String
         For Each mtc In Regex.Matches(strCode, "\bORDER\s+BY\b", RegexOptions.IgnoreCase).Reverse()
-            Dim intOpen = Enclosing(strCode, mtc.Index, -1)
-            If intOpen >= 0 AndAlso Regex.IsMatch(strCode.Substring(intOpen + 1), "^\s*SELECT\b", RegexOptions.IgnoreCase) Then
-                strCode = strCode.Insert(Enclosing(strCode, mtc.Index, 1), " LIMIT 18446744073709551615 ")
+            Dim intDepth = Depth(strCode, mtc.Index)
+            If intDepth = 0 Then Continue For
+            Dim intOpen = Enumerable.Range(0, mtc.Index).Last(Function(i) strCode(i) = "("c AndAlso Depth(strCode, i) = intDepth - 1)
+            Dim intShut = Enumerable.Range(mtc.Index, strCode.Length - mtc.Index).First(Function(i) strCode(i) = ")"c AndAlso Depth(strCode, i) = intDepth)
+            If Regex.IsMatch(strCode.Substring(intOpen + 1), "^\s*SELECT\b", RegexOptions.IgnoreCase) Then
+                strCode = strCode.Insert(intShut, " LIMIT 18446744073709551615 ")
             End If
         Next
         Return strCode
-    End Function
-
-    ' The parenthesis that encloses intIndex, searched backwards (intStep -1) or forwards (1); -1 at top level.
-    Private Function Enclosing(strCode As String, intIndex As Integer, intStep As Integer) As Integer
-        Dim intLevel = 0
-        For intIdx = intIndex To If(intStep < 0, 0, strCode.Length - 1) Step intStep
-            If strCode(intIdx) = If(intStep < 0, ")"c, "("c) Then intLevel += 1
-            If strCode(intIdx) = If(intStep < 0, "("c, ")"c) Then
-                If intLevel = 0 Then Return intIdx
-                intLevel -= 1
-            End If
-        Next
-        Return -1
     End Function
 
     Private Function TopLevel(strCode As String, strWord As String, intStart As Integer) As Integer
