@@ -129,7 +129,7 @@ Partial Public Class mclsKMF
                 ' lngCCD and decURIZAN are paired by position. decURIZAN must have at least as
                 ' many elements as lngCCD, because the bind count is taken from lngCCD alone.
                 cmd.ArrayBindCount = lngCCD.Count()
-                cmd.Parameters.Add(New Oracle.DataAccess.Client.OracleParameter("URIZAN", Oracle.DataAccess.Client.OracleDbType.Int64, decURIZAN.ToArray(), ParameterDirection.Input))
+                cmd.Parameters.Add(New Oracle.DataAccess.Client.OracleParameter("URIZAN", Oracle.DataAccess.Client.OracleDbType.Decimal, decURIZAN.ToArray(), ParameterDirection.Input))
                 cmd.Parameters.Add(New Oracle.DataAccess.Client.OracleParameter("CCD", Oracle.DataAccess.Client.OracleDbType.Int64, lngCCD.ToArray(), ParameterDirection.Input))
                 cmd.ExecuteNonQuery()
             End Using
@@ -214,7 +214,7 @@ Partial Public Class mclsKMF
         'v2.3.0.0↓↓
         strSQL = strSQL & "  AND B.TENPO BETWEEN " & intTenpo_S & " AND " & intTenpo_E
         'v2.3.0.0↑↑
-        strSQL = strSQL & "  AND B.KUBN = 0 AND B.DKUBN = 100 "
+        strSQL = strSQL & "  AND B.KUBN = 0 AND B.DKUBN = 100 AND B.DELDATE = 0 "
         ' The previous closing date must be strictly before intDate. A closing on intDate itself
         ' does not count, unlike Fnc直近売掛締日取得, which uses <=.
         strSQL = strSQL & "  AND B.S_DATE < " & intDate & ") "

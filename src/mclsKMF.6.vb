@@ -699,12 +699,12 @@ Partial Public Class mclsKMF
                 Case 0
                     ' UDATE is only raised, never lowered, so an older trade cannot move the trade
                     ' date back.
-                    strSQL = strSQL & " AND UDATE < " & intDate
+                    strSQL = strSQL & " AND NVL(UDATE,0) < " & intDate
                 Case 28
                     ' Point fields move only forward: the stored PDATE/PTIME is combined the same
                     ' way as lng判定時間, and an older or equal timestamp leaves the row unchanged.
                     ' Zero rows updated still counts as success.
-                    strSQL = strSQL & " AND PDATE * 1000000 + PTIME < " & lng判定時間
+                    strSQL = strSQL & " AND NVL(PDATE,0) * 1000000 + NVL(PTIME,0) < " & lng判定時間
             End Select
             Fnc取引更新 = FncSql_write_Exec取引更新(strSQL)
         End With

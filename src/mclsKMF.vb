@@ -146,6 +146,7 @@ Partial Public Class mclsKMF
                 '　KMF.KANA≠ADMemberデータ.（お客様フリガナ）、かつ
                 '　KMF.TEL=ADMemberデータ.（TEL）、かつ
                 '　KMF.TYMD≠ADMemberデータ.（生年月日）の場合、削除
+                strSQL = strSQL & "     AND Trim(Replace(A.KANA ,'　','')) != '" & Replace(strKANA, "'", "''") & "'"
                 strSQL = strSQL & "     AND Trim(A.TEL) = '" & Replace(strTEL, "'", "''") & "'"
                 strSQL = strSQL & "     AND A.TYMD != " & intTYMD
             ' Any other intType adds no filter, and every non-deleted customer of the company is

@@ -598,7 +598,7 @@ Partial Public Class mclsKMF
         strSQL = strSQL & "   AND  A.CD       = B.KYAKU(+) " & vbNewLine
         strSQL = strSQL & "   AND  0          = B.DELDATE(+) "
         strSQL = strSQL & "   AND  0          = B.DKUBN(+) "
-        strSQL = strSQL & "   AND  ( 1 = B.KUBN(+) or 2 = B.KUBN(+) )"
+        strSQL = strSQL & "   AND  B.KUBN(+) BETWEEN 1 AND 2 "
         strSQL = strSQL & " GROUP BY A.CD "
 
         dtbTable.Clear()

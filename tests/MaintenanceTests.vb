@@ -16,6 +16,13 @@ Public Class MaintenanceTests
         Assert.True(kmf.Fnc取引日付_Syori(5, 20250401, 0, 1, 100, 101, 0, 20250402, 111500))
         kmf.mtrnOracle.Commit()
         Assert.Equal({20250301D, 20250302D, 20250302D, 101500D}, Table("SELECT UDATE, HENDATE, KOSDATE, KOSTIME FROM KMF").Rows(0).ItemArray)
+
+        ' A trade date never set (NULL) is set by the next trade.
+        Exec("UPDATE KMF SET UDATE = NULL")
+        kmf.mtrnOracle = kmf.mcnnMate.BeginTransaction()
+        Assert.True(kmf.Fnc取引日付_Syori(0, 20250201, 0, 1, 100, 101, 0, 20250303, 90000))
+        kmf.mtrnOracle.Commit()
+        Assert.Equal(20250201D, Value("SELECT UDATE FROM KMF"))
     End Sub
 
     <Fact>
@@ -33,6 +40,9 @@ Public Class MaintenanceTests
         Assert.True(kmf.Fnc取引日付_Syori(28, 20250102, 90000, 1, 100, 101, 30, 20250102, -153000, 20260101))
         Assert.Equal({0D, 20250102D, 90000D, 20D, 20260101D}, Dates())
         Assert.Equal(153000D, Value("SELECT KOSTIME FROM KMF"))
+        Exec("UPDATE KMF SET PDATE = NULL, PTIME = NULL")
+        Assert.True(kmf.Fnc取引日付_Syori(28, 20250101, 80000, 1, 100, 101, 40, 20250101, 80000))
+        Assert.Equal({0D, 20250101D, 80000D, 40D, 20260101D}, Dates())
         kmf.mtrnOracle.Commit()
     End Sub
 

@@ -110,6 +110,8 @@ Public Class SalesTests
         Assert.Equal({1D}, fncCDs(0))
         Assert.Equal({2D}, fncCDs(1))
         Assert.Equal({3D}, fncCDs(2))
+        ' A customer with the member's kana is not one to delete.
+        Assert.Empty(Load(Function(t) kmf.FncＡＤ顧客_新規(t, "ﾔﾏﾀﾞﾀﾛｳ", "03", 19900101, 2)).Rows)
         Assert.Equal({1D, 2D, 3D}, fncCDs(9))
     End Sub
 
@@ -245,6 +247,7 @@ Public Class SalesTests
         AddSale(1, 500, 20250120, 0, 100)
         AddSale(1, 500, 20250220, 0, 100)
         AddSale(2, 500, 20250210, 0, 100)
+        Exec("INSERT INTO URTZT (KAISYA, TENPO, KYAKU, S_DATE, KUBN, DKUBN, DELDATE) VALUES (1, 1, 500, 20250215, 0, 100, 20250216)")
 
         Dim dtb = Load(Function(t) kmf.Fnc顧客売掛範囲取得_H0941QF(t, 0, 999, 20, 20250220, 0, 1))
         Assert.Equal({500D, 501D}, Column(dtb, "TOKUI"))
@@ -284,17 +287,17 @@ Public Class SalesTests
         Assert.Equal({510D, 150D, 0D}, Table("SELECT CCD, URIZAN, DELFLAG FROM SKMF").Rows(0).ItemArray)
 
         kmf.mtrnOracle = kmf.mcnnMate.BeginTransaction()
-        Assert.True(kmf.Fnc売掛残速報_UpDate({500L, 600L}, {501L, 601L}, {7D, 8D}))
+        Assert.True(kmf.Fnc売掛残速報_UpDate({500L, 600L}, {501L, 601L}, {7.25D, 8D}))
         kmf.mtrnOracle.Commit()
-        Assert.Equal({0D, 7D, 8D}, Column(Table("SELECT URIZAN FROM KMF ORDER BY CD"), "URIZAN"))
-        Assert.Equal({7D, 150D, 8D}, Column(Table("SELECT URIZAN FROM SKMF WHERE DELFLAG = 0 ORDER BY CCD"), "URIZAN"))
+        Assert.Equal({0D, 7.25D, 8D}, Column(Table("SELECT URIZAN FROM KMF ORDER BY CD"), "URIZAN"))
+        Assert.Equal({7.25D, 150D, 8D}, Column(Table("SELECT URIZAN FROM SKMF WHERE DELFLAG = 0 ORDER BY CCD"), "URIZAN"))
 
         Exec("INSERT INTO KAURKAN (KAISYA, TENPO, TNMTNO, CD) VALUES (1, 3, 2, 500)")
         Exec("UPDATE KMF SET ULASTDATE = 20250131")
         kmf.mtrnOracle = kmf.mcnnMate.BeginTransaction()
         Assert.True(kmf.UpdateUrizanSetULastDate(3, 2))
         kmf.mtrnOracle.Commit()
-        Assert.Equal({20250131D, 7D, 8D}, Column(Table("SELECT URIZAN FROM KMF ORDER BY CD"), "URIZAN"))
+        Assert.Equal({20250131D, 7.25D, 8D}, Column(Table("SELECT URIZAN FROM KMF ORDER BY CD"), "URIZAN"))
     End Sub
 
     <Fact>

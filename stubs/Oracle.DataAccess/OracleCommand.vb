@@ -32,6 +32,8 @@ Public Class OracleCommand
         For Each prm In Parameters
             Dim objValue = prm.mobjValue
             If intIdx >= 0 AndAlso TypeOf objValue Is Array Then objValue = DirectCast(objValue, Array).GetValue(intIdx)
+            ' Bound as its declared type, as ODP.NET does: a Decimal bound as Int64 loses its fraction.
+            If TypeOf objValue Is IConvertible AndAlso Not IsDBNull(objValue) Then objValue = Convert.ChangeType(objValue, prm.mtypDb)
             cmd.Parameters.AddWithValue("@" & prm.mstrName, objValue)
         Next
         Return cmd
@@ -46,15 +48,18 @@ Public Class OracleParameter
 
     Friend ReadOnly mstrName As String
     Friend ReadOnly mobjValue As Object
+    Friend ReadOnly mtypDb As TypeCode
 
     Public Sub New(strName As String, typDb As OracleDbType, objValue As Object, typDirection As ParameterDirection)
         mstrName = strName
         mobjValue = objValue
+        mtypDb = typDb
     End Sub
 
 End Class
 
 Public Enum OracleDbType
-    Int32
-    Int64
+    Int32 = TypeCode.Int32
+    Int64 = TypeCode.Int64
+    [Decimal] = TypeCode.Decimal
 End Enum

@@ -43,6 +43,9 @@ Friend Module OracleSql
         Next
 
         Dim lstOn = lstCond.Where(Function(strCond) strCond.Contains("(+)")).ToList()
+        If lstOn.Any(Function(strCond) Regex.IsMatch(strCond, "\bOR\b", RegexOptions.IgnoreCase)) Then
+            Throw New InvalidOperationException("ORA-01719: outer join operator (+) not allowed in operand of OR or IN")
+        End If
         Dim strAlias = Regex.Match(lstOn(0), "(\w+)\s*\.\s*\w+\s*\(\+\)").Groups(1).Value
         Dim strTable = lstItem.First(Function(strItem) Regex.IsMatch(strItem, "\b" & strAlias & "\s*$", RegexOptions.IgnoreCase))
         lstItem.Remove(strTable)
