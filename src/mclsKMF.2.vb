@@ -247,7 +247,7 @@ Partial Public Class mclsKMF
             Fnc顧客売掛範囲取得_H0941QF = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -319,7 +319,7 @@ Partial Public Class mclsKMF
             ' MAX into 0.
             intRet = -1
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intRet
 
@@ -368,7 +368,7 @@ Partial Public Class mclsKMF
             Fnc紹介者_DataTable_Get = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 

@@ -53,7 +53,7 @@ Partial Public Class mclsKMF
         End Try
 
         'データリーダーを閉じる
-        If Not Me.drdMate.IsClosed Then
+        If Me.drdMate IsNot Nothing AndAlso Not Me.drdMate.IsClosed Then
             Me.drdMate.Close()
         End If
         Return blnRet
@@ -274,7 +274,7 @@ Partial Public Class mclsKMF
         End If
 
         'データリーダーを閉じる
-        Call Me.drdMate.Close()
+        If Me.drdMate IsNot Nothing Then Call Me.drdMate.Close()
         Return (blnFlag)
     End Function
 
@@ -312,7 +312,7 @@ Partial Public Class mclsKMF
         End If
 
         'データリーダーを閉じる
-        Call Me.drdMate.Close()
+        If Me.drdMate IsNot Nothing Then Call Me.drdMate.Close()
         Return (blnFlag)
     End Function
     ''' <summary>
@@ -340,7 +340,7 @@ Partial Public Class mclsKMF
         End If
 
         'データリーダーを閉じる
-        Call Me.drdMate.Close()
+        If Me.drdMate IsNot Nothing Then Call Me.drdMate.Close()
         fncKmf_Check2 = blnFlag
     End Function
 
@@ -556,7 +556,7 @@ Partial Public Class mclsKMF
         End If
 
         'データリーダーを閉じる
-        Call Me.drdMate.Close()
+        If Me.drdMate IsNot Nothing Then Call Me.drdMate.Close()
 
         Return (blnFlag)
 

@@ -263,7 +263,7 @@ Partial Public Class mclsKMF
 
         End If
 
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
     End Function
 
@@ -305,7 +305,7 @@ Partial Public Class mclsKMF
 
         ' drdMate is one reader shared by the whole instance, so calls must not overlap or nest.
         ' It is closed here only if it is still open.
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             ' データリーダーのクローズ
             drdMate.Close()
         End If
@@ -345,7 +345,7 @@ Partial Public Class mclsKMF
             fncSQL_DataTable_Index_Get_1 = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             ' データリーダーのクローズ
             drdMate.Close()
         End If
@@ -384,7 +384,7 @@ Partial Public Class mclsKMF
             fncSQL_DataTable_Index_Get2 = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             ' データリーダーのクローズ
             drdMate.Close()
         End If
@@ -415,7 +415,7 @@ Partial Public Class mclsKMF
                 End If
             End With
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class mclsKMF
 
         End If
 
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
     End Function
 
@@ -532,7 +532,7 @@ Partial Public Class mclsKMF
 
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             ' データリーダーのクローズ
             drdMate.Close()
         End If
@@ -595,7 +595,7 @@ Partial Public Class mclsKMF
 
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             ' データリーダーのクローズ
             drdMate.Close()
         End If

@@ -113,7 +113,7 @@ Partial Public Class mclsKMF
             FncKMF_DataTable_Get = False
         End Try
 
-        If drdMate.IsClosed <> True Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed <> True Then
             drdMate.Close()
         End If
 
@@ -239,7 +239,7 @@ Partial Public Class mclsKMF
             FncKMF_DataTable_Get_A = False
         End Try
 
-        If drdMate.IsClosed <> True Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed <> True Then
             drdMate.Close()
         End If
 
@@ -517,7 +517,7 @@ Partial Public Class mclsKMF
 
         End Try
 
-        If drdMate.IsClosed <> True Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed <> True Then drdMate.Close()
 
     End Function
 #End Region
@@ -612,7 +612,7 @@ Partial Public Class mclsKMF
 
         End Try
 
-        If drdMate.IsClosed <> True Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed <> True Then drdMate.Close()
 
     End Function
 #End Region
@@ -789,7 +789,7 @@ Partial Public Class mclsKMF
             Fnc顧客売掛範囲取得 = False
         End Try
 
-        If drdMate.IsClosed <> True Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed <> True Then drdMate.Close()
         Exit Function
 
     End Function

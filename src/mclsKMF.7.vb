@@ -72,7 +72,7 @@ Partial Public Class mclsKMF
         End Try
 
         '後処理
-        If drdMate.IsClosed = False Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then drdMate.Close()
 
         Return blnReturn
 
@@ -163,7 +163,7 @@ Partial Public Class mclsKMF
         End Try
 
         '後処理
-        If drdMate.IsClosed = False Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then drdMate.Close()
 
         Return blnReturn
 
@@ -242,7 +242,7 @@ Partial Public Class mclsKMF
         End Try
 
         '後処理
-        If drdMate.IsClosed = False Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then drdMate.Close()
 
         Return blnReturn
 
@@ -335,7 +335,7 @@ Partial Public Class mclsKMF
         End Try
 
         '後処理
-        If drdMate.IsClosed = False Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then drdMate.Close()
 
         Return blnReturn
 
@@ -556,7 +556,7 @@ Partial Public Class mclsKMF
         End If
 
         '後処理
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intRstDate
 

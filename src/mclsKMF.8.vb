@@ -139,7 +139,7 @@ Partial Public Class mclsKMF
         Else
             intRet = 0
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intRet
     End Function
@@ -190,7 +190,7 @@ Partial Public Class mclsKMF
             blnRet = False
         End Try
 
-        If Not drdMate.IsClosed Then
+        If drdMate IsNot Nothing AndAlso Not drdMate.IsClosed Then
             drdMate.Close()
         End If
 
@@ -480,7 +480,7 @@ Partial Public Class mclsKMF
         Else
             intRet = 0
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intRet
     End Function
@@ -512,7 +512,7 @@ Partial Public Class mclsKMF
         Else
             intRet = 0
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intRet
     End Function

@@ -93,7 +93,7 @@ Partial Public Class mclsKMF
             FncＡＤ顧客_取得 = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -176,7 +176,7 @@ Partial Public Class mclsKMF
             FncＡＤ顧客_新規 = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -293,7 +293,7 @@ Partial Public Class mclsKMF
             End With
         End If
 
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return blnRet
 
@@ -340,7 +340,7 @@ Partial Public Class mclsKMF
             FncKMF_DataTable_Get_CCD = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -365,8 +365,6 @@ Partial Public Class mclsKMF
         '' 顧客コード・入会年度別
         strSQL = strSQL & " SELECT  NVL(A.CD     ,0) AS CD "
         If blnMax = False Then
-            ' A NULL NYUKAI counts as 0, so with MIN a CD that has one NULL row gets 0. For
-            ' example, rows 7 and NULL give 0 for MIN and 7 for MAX.
             strSQL = strSQL & " ,MIN(NVL(A.NYUKAI ,0)) AS NYUKAI "
         Else
             strSQL = strSQL & " ,MAX(NVL(A.NYUKAI ,0)) AS NYUKAI "
@@ -374,6 +372,7 @@ Partial Public Class mclsKMF
         strSQL = strSQL & "  FROM KMF A "
         strSQL = strSQL & " WHERE A.KAISYA = " & mintKaisya
         strSQL = strSQL & "   AND A.DELDATE = 0 "
+        strSQL = strSQL & "   AND NVL(A.NYUKAI ,0) <> 0 "
         strSQL = strSQL & " GROUP BY A.CD "
 
         DBTable.Clear()
@@ -394,7 +393,7 @@ Partial Public Class mclsKMF
             FncKMF_DataTable_NYUKAI = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -437,7 +436,7 @@ Partial Public Class mclsKMF
             End With
         End If
 
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return blnRet
 
@@ -484,7 +483,7 @@ Partial Public Class mclsKMF
             FncKMF_NM_SKUBN_DataTable_Get = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -592,7 +591,7 @@ Partial Public Class mclsKMF
             Fnc顧客ランク２_ALLKMF_Get = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -636,7 +635,7 @@ Partial Public Class mclsKMF
             Fnc顧客ランク２_URTZM_Get = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -698,7 +697,7 @@ Partial Public Class mclsKMF
             Fnc顧客売掛範囲取得_H0907YK = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 
@@ -758,7 +757,7 @@ Partial Public Class mclsKMF
             Fnc売掛残速報用_Get = False
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 

@@ -544,7 +544,7 @@ Partial Public Class mclsKMF
             intKYK_CNT = 0
         End If
 
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
 
         Return intKYK_CNT
 
