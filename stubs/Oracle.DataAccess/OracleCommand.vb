@@ -33,7 +33,7 @@ Public Class OracleCommand
             Dim objValue = prm.mobjValue
             If intIdx >= 0 AndAlso TypeOf objValue Is Array Then objValue = DirectCast(objValue, Array).GetValue(intIdx)
             ' Bound as its declared type, as ODP.NET does: a Decimal bound as Int64 loses its fraction.
-            If TypeOf objValue Is IConvertible AndAlso Not IsDBNull(objValue) Then objValue = Convert.ChangeType(objValue, prm.mtypDb)
+            If TypeOf objValue Is IConvertible AndAlso Not IsDBNull(objValue) Then objValue = Convert.ChangeType(objValue, CType(prm.mtypDb, TypeCode))
             cmd.Parameters.AddWithValue("@" & prm.mstrName, objValue)
         Next
         Return cmd
@@ -48,7 +48,7 @@ Public Class OracleParameter
 
     Friend ReadOnly mstrName As String
     Friend ReadOnly mobjValue As Object
-    Friend ReadOnly mtypDb As TypeCode
+    Friend ReadOnly mtypDb As OracleDbType
 
     Public Sub New(strName As String, typDb As OracleDbType, objValue As Object, typDirection As ParameterDirection)
         mstrName = strName
