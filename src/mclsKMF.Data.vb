@@ -398,7 +398,7 @@ Partial Public Class mclsKMF
             strSQL &= ")"
         End With
 
-        blnRet = fnc更新SQL実行(1, strSQL)
+        blnRet = fnc更新SQL実行(新規, strSQL)
 
         Return blnRet
     End Function

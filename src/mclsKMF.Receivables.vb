@@ -501,7 +501,7 @@ Partial Public Class mclsKMF
 
         End With
 
-        Return fnc更新SQL実行(2, strSQL)
+        Return fnc更新SQL実行(変更, strSQL)
 
     End Function
 

@@ -306,8 +306,8 @@ Partial Public Class mclsKMF
 
     ''' <summary>
     ''' Runs one statement in its own transaction. Only after the commit does it log with
-    ''' mudtKMF(0).mlngCCD: int処理 1 logs a new entry, 2 a change, 3 a delete. Any other value logs
-    ''' nothing.
+    ''' mudtKMF(0).mlngCCD: int処理 新規 logs a new entry, 変更 a change, 削除 a delete. Any other value
+    ''' logs nothing.
     ''' </summary>
     Private Function fnc更新SQL実行(ByVal int処理 As Integer, ByVal strSQL As String) As Boolean
         ' 更新系ＳＱＬ実行
@@ -327,11 +327,11 @@ Partial Public Class mclsKMF
             lngCount = mcmdMate.ExecuteNonQuery
             mtrnOracle.Commit()
 
-            If int処理 = 1 Then
+            If int処理 = 新規 Then
                 mobjcommDB.psbログ出力(mstrPGMID & ",顧客ｺｰﾄﾞ:" & Format(mudtKMF(0).mlngCCD, "#############0") & " を顧客マスターに新規登録しました。 担当者:" & Format(mlngTANTO, "####0"))
-            ElseIf int処理 = 2 Then
+            ElseIf int処理 = 変更 Then
                 mobjcommDB.psbログ出力(mstrPGMID & ",顧客ｺｰﾄﾞ:" & Format(mudtKMF(0).mlngCCD, "#############0") & " を顧客マスターに変更登録しました。 担当者:" & Format(mlngTANTO, "####0"))
-            ElseIf int処理 = 3 Then
+            ElseIf int処理 = 削除 Then
                 mobjcommDB.psbログ出力(mstrPGMID & ",顧客ｺｰﾄﾞ:" & Format(mudtKMF(0).mlngCCD, "#############0") & " を顧客マスターから削除しました。   担当者:" & Format(mlngTANTO, "####0"))
             End If
 
