@@ -32,9 +32,6 @@ Partial Public Class mclsKMF
     ''' </summary>
     Public Function fnc顧客_get2() As Boolean
         Dim strSQL As String = Nothing
-        Dim strPGM_ID As String
-
-        strPGM_ID = mstrPGMID
 
         fnc顧客_get2 = False
 

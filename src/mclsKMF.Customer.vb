@@ -249,7 +249,6 @@ Partial Public Class mclsKMF
     ''' </summary>
     Public Function fncKmf_Check() As Boolean
         Dim strSQL As String = ""
-        Dim STR_PROCNAME As String = mstrPGMID
         Dim blnFlag As Boolean = False
 
         strSQL = " SELECT "
@@ -283,7 +282,6 @@ Partial Public Class mclsKMF
     ''' </summary>
     Public Function fncKmf_Check_MAXCCD() As Boolean
         Dim strSQL As String = ""
-        Dim STR_PROCNAME As String = mstrPGMID
         Dim blnFlag As Boolean = False
 
         strSQL = " SELECT "
@@ -321,7 +319,6 @@ Partial Public Class mclsKMF
     ''' </summary>
     Public Function fncKmf_Check2() As Boolean
         Dim strSQL As String = Nothing
-        Dim STR_PROCNAME As String = mstrPGMID
         Dim blnFlag As Boolean = False
 
         strSQL = "SELECT NVL(NM, ' ')" & vbCrLf
@@ -350,7 +347,6 @@ Partial Public Class mclsKMF
     Public Function fnc顧客_get() As Boolean
 
         Dim strSQL As String = ""
-        Dim STR_PROCNAME As String = mstrPGMID
         Dim blnFlag As Boolean = False
 
         '-- SQL文設定

@@ -278,11 +278,7 @@ Partial Public Class mclsKMF
     '　テーブル作成(SQL開放無し)
     ' ****************************************************************
     Public Function fncSQL_DataTable_EXEC(ByVal strSQL As String) As Boolean
-        Dim intFloor As Integer
         Dim drdTable As OracleDataReader
-        Dim alstStock As New ArrayList
-
-        intFloor = 0
 
         Try
             With mcmdMate
@@ -311,7 +307,6 @@ Partial Public Class mclsKMF
     ''' </summary>
     Private Function fnc更新SQL実行(ByVal int処理 As Integer, ByVal strSQL As String) As Boolean
         ' 更新系ＳＱＬ実行
-        Dim lngCount As Integer
 
         mtrnOracle = mcnnMate.BeginTransaction()
 
@@ -324,7 +319,7 @@ Partial Public Class mclsKMF
             End With
             mcmdMate.Transaction = mtrnOracle
 
-            lngCount = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
             mtrnOracle.Commit()
 
             If int処理 = 新規 Then
@@ -355,7 +350,6 @@ Partial Public Class mclsKMF
     ''' routine is used.
     ''' </summary>
     Public Function FncSQL_write_Exec_No(ByVal strSQL As String) As Boolean
-        Dim lngCount As Integer
 
         Try
             ' コマンドオブジェクトへ設定
@@ -365,7 +359,7 @@ Partial Public Class mclsKMF
                 .Connection = mcnnMate
             End With
             mcmdMate.Transaction = mtrnOracle
-            lngCount = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
 
             FncSQL_write_Exec_No = True
 
@@ -388,7 +382,6 @@ Partial Public Class mclsKMF
     ''' Returns True when the statement runs, even if it changes no rows.
     ''' </summary>
     Public Function FncSQL_write_Exec(ByVal strSQL As String) As Boolean
-        Dim lngCount As Integer
 
         FncSQL_write_Exec = True
 
@@ -403,7 +396,7 @@ Partial Public Class mclsKMF
                 .Connection = mcnnMate
             End With
             mcmdMate.Transaction = mtrnOracle
-            lngCount = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
             mtrnOracle.Commit()
 
 
@@ -715,7 +708,6 @@ Partial Public Class mclsKMF
     ''' always logs with psbログ出力ERR whatever gblnAutoRun is.
     ''' </summary>
     Private Function FncSql_write_Exec取引更新(ByVal strSQL As String) As Boolean
-        Dim lngCount As Integer
 
         Try
             ' コマンドオブジェクトへ設定
@@ -725,7 +717,7 @@ Partial Public Class mclsKMF
                 .Connection = mcnnMate
             End With
             mcmdMate.Transaction = mtrnOracle
-            lngCount = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
             FncSql_write_Exec取引更新 = True
 
         Catch objException As Exception

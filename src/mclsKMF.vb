@@ -223,14 +223,9 @@ Partial Public Class mclsKMF
     End Function
 
     Function FncDM顧客_get() As Boolean
-        Const THIS_METHOD_NAME As String = "FncDM顧客_get"
 
-        Dim pblnResult As Boolean = True
         Dim strSQL As String = ""
-        Dim Name_Method As String = mstrPGMID
         Dim blnRet As Boolean = False
-
-        Dim drdTmp As OracleDataReader
 
         ''---------------------------------------------------------------------------------------------------------------------------------
         '' SQL編集
@@ -400,14 +395,8 @@ Partial Public Class mclsKMF
     End Function
     Function FncKokyaku_Last_CD() As Boolean
 
-        Const THIS_METHOD_NAME As String = "FncKokyaku_Last_CD"
-
-        Dim pblnResult As Boolean = True
         Dim strSQL As String = ""
-        Dim Name_Method As String = mstrPGMID
         Dim blnRet As Boolean = False
-
-        Dim drdTmp As OracleDataReader
 
         ''---------------------------------------------------------------------------------------------------------------------------------
         '' SQL編集
