@@ -7,7 +7,7 @@ Imports System.Linq
 
 Imports Microsoft.VisualBasic
 Imports System
-Imports clsCommDB.clsCommDB
+Imports clsCommDB
 
 Partial Public Class mclsKMF
 

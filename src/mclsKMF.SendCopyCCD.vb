@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports Oracle.DataAccess.Client
 Imports clsCommDB.mclsCommDB
-Imports clsKMF.mclsKMF
 Partial Public Class mclsKMF
 
 
