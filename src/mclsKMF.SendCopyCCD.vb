@@ -517,7 +517,7 @@ Partial Public Class mclsKMF
     ''' </summary>
     Public Function Fnc削除顧客_件数() As Integer
 
-        Dim fncKN_KYK As Boolean
+        Dim blnRet As Boolean
         Dim intKYK_CNT As Integer = 0
 
         'SQL文作成
@@ -531,9 +531,9 @@ Partial Public Class mclsKMF
         strSQL = strSQL & "      AND DELDATE = 0 "
 
         'SQL文実行
-        fncKN_KYK = fncSQL_Read_Exec(strSQL)
+        blnRet = fncSQL_Read_Exec(strSQL)
 
-        If fncKN_KYK = True Then
+        If blnRet = True Then
             With drdMate
                 If .Read = True Then
                     intKYK_CNT = CInt(.Item(0))
